@@ -325,6 +325,20 @@ Public Class frmBrowser
         Log.Write(msg, 2)
         lblStatus.Text = msg
         AlbeRo.Design.Layout.Position(lblStatus, Me, 2, 2, 0, 0)
+        Application.DoEvents()
+    End Sub
+
+    Private Sub OnFormProgressChange(ByVal percent As Integer) Handles Me.ProgressChange
+        prgStatus.Value = percent
+        prgStatus.Visible = (percent < 100)
+    End Sub
+
+    Private Sub OnFormMouseVisible(ByVal state As Boolean) Handles Me.MouseVisible
+        If (state = True) Then
+            Input.Mouse.Show()
+        Else
+            Input.Mouse.Hide()
+        End If
     End Sub
 
     Private Sub OnFormTerminate() Handles Me.FormTerminate
