@@ -50,8 +50,8 @@ Module Client
             Log.Write("Processing Arguments", Log.Level.Info, Log.Type.Debug, True)
 
             ' Index 0 is the program path, so options start at 1 and are read as name/value pairs.
-            ' A trailing option with no value makes Arguments(i + 1) out of range and throws.
-            For i = 1 To Arguments.Length - 1 Step 2
+            ' A trailing option with no value is skipped.
+            For i = 1 To Arguments.Length - 2 Step 2
                 Log.Write(String.Format("... {0}: {1}", LCase(Arguments(i)), Arguments(i + 1)), Log.Level.Info, Log.Type.Debug, True)
                 ' Option names are matched case-insensitively. Unknown options are skipped along
                 ' with their value.
@@ -87,6 +87,8 @@ Module Client
             Frm = New frmBrowser
             ' This blocks until the browser form closes.
             Frm.ShowDialog()
+            ' Keeps the mutex, and so the single-copy guard, alive until the form closes.
+            GC.KeepAlive(Mutex)
 
         Else
 

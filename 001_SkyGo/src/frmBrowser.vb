@@ -159,7 +159,7 @@ Public Class frmBrowser
         If Client.Settings.Contains(key) Then
             Return Client.Settings(key)
         Else
-            Return VariantType.Null
+            Return DBNull.Value
         End If
     End Function
 
@@ -194,7 +194,7 @@ Public Class frmBrowser
 
                 Dim jQueryElement As HtmlElement = Me.WebBrowser.Document.CreateElement("script")
                 jQueryElement.SetAttribute("type", "text/javascript")
-                jQueryElement.InnerText = New IO.StreamReader(IO.Path.GetDirectoryName(Application.ExecutablePath) & "\jquery.min.js").ReadToEnd()
+                jQueryElement.InnerText = IO.File.ReadAllText(IO.Path.GetDirectoryName(Application.ExecutablePath) & "\jquery.min.js")
 
                 Me.WebBrowser.Document.Body.AppendChild(jQueryElement)
 
@@ -202,7 +202,7 @@ Public Class frmBrowser
 
                 Dim controllerElement As HtmlElement = Me.WebBrowser.Document.CreateElement("script")
                 controllerElement.SetAttribute("type", "text/javascript")
-                controllerElement.InnerText = New IO.StreamReader(IO.Path.GetDirectoryName(Application.ExecutablePath) & "\inject.min.js").ReadToEnd()
+                controllerElement.InnerText = IO.File.ReadAllText(IO.Path.GetDirectoryName(Application.ExecutablePath) & "\inject.min.js")
 
                 Me.WebBrowser.Document.Body.AppendChild(controllerElement)
 
@@ -283,6 +283,7 @@ Public Class frmBrowser
             Catch ex As Exception
                 Status = "Error Downloading Requirement:" & vbNewLine & url & vbNewLine & vbNewLine & "Please download and install locally."
                 Me.Terminate = True
+                Exit Sub
             End Try
         End If
 
@@ -298,6 +299,7 @@ Public Class frmBrowser
         Status = ("Loading Channel List")
         m_xmlstream = wc.OpenRead("http://epgservices.sky.com/4.3.0/api/2.0//region/xml/4110/101")
         m_xmldoc = XDocument.Load(m_xmlstream)
+        m_xmlstream.Close()
 
         Dim results = From p In m_xmldoc.Descendants().Elements()
                       Where p.Name.LocalName = "list"
@@ -308,6 +310,7 @@ Public Class frmBrowser
         Next
 
         m_channel.index = Client.Channels.IndexOfValue(CStr(Settings("channel.id")))
+        If (m_channel.index = -1) Then m_channel.index = 0
         m_channel.key = Client.Channels.GetKey(m_channel.index)
         m_channel.value = Client.Channels(m_channel.key)
 
@@ -412,7 +415,7 @@ Public Class frmBrowser
             End If
         ElseIf (state = False) Then
             Dim currentpos = Input.Mouse.Position
-            Dim target As Point = New Point(Client.Frm.Bounds.Top, Client.Frm.Bounds.Left) + _
+            Dim target As Point = New Point(Client.Frm.Bounds.Left, Client.Frm.Bounds.Top) + _
                                   New Point(Client.Frm.Bounds.Width() / 2, Client.Frm.Bounds.Height() / 2)
 
             Input.Mouse.Position = target

@@ -46,7 +46,7 @@ Public Class ClientTests
 
             Client.Settings("channel.id") = 1404
             Assert.Equal(1404, CInt(frm.Setting("channel.id")))
-            Assert.Equal(VariantType.Null, frm.Setting("channel.unknown"))
+            Assert.Equal(DBNull.Value, frm.Setting("channel.unknown"))
 
             frm.Notice("page notice")
             frm.Warning("page warning", 2)
@@ -94,7 +94,7 @@ Public Class ClientTests
         AlbeRo.Design.Layout.Position(box, screen, 4, 4, 5, 7)
         Assert.Equal(New Point(3, 4), box.Location)
         AlbeRo.Design.Layout.Position(box, screen, 3, 3, 5, 7)
-        Assert.Equal(New Point(screen.Width + 7, screen.Height + 5), box.Location)
+        Assert.Equal(New Point(screen.Width - 10 + 7, screen.Height - 10 + 5), box.Location)
         AlbeRo.Design.Layout.Position(box, screen, 1, 1, 5, 7)
         Assert.Equal(New Point(7, 5), box.Location)
     End Sub

@@ -72,9 +72,9 @@ namespace AlbeRo.Design
 			}
 			else if ((verticalNum == PV_BOTTOM))
 			{
-				// Top becomes the reference height plus the offset, so 600 and 10 give 610.
+				// Top becomes the reference height less the component height plus the offset, so 600, 100 and 10 give 510.
 				NewLateBinding.LateSet(argObj, null, "top", new object[] {
-					Operators.AddObject(NewLateBinding.LateGet(refObj, null, "Height", new object[0], null, null, null), offsetVertical)
+					Operators.AddObject(Operators.SubtractObject(NewLateBinding.LateGet(refObj, null, "Height", new object[0], null, null, null), NewLateBinding.LateGet(argObj, null, "Height", new object[0], null, null, null)), offsetVertical)
 				}, null, null);
 			}
 
@@ -98,7 +98,7 @@ namespace AlbeRo.Design
 			else if ((num == PH_RIGHT))
 			{
 				NewLateBinding.LateSet(argObj, null, "left", new object[] {
-					Operators.AddObject(NewLateBinding.LateGet(refObj, null, "width", new object[0], null, null, null), offsetHorizontal)
+					Operators.AddObject(Operators.SubtractObject(NewLateBinding.LateGet(refObj, null, "width", new object[0], null, null, null), NewLateBinding.LateGet(argObj, null, "width", new object[0], null, null, null)), offsetHorizontal)
 				}, null, null);
 			}
 			return;
