@@ -21,26 +21,21 @@ namespace AlbeRo.Design
 		/// </summary>
 		public static void FullScreen(ref object component)
 		{
-			object argObj = component;
-			NewLateBinding.LateSet(argObj, null, "Left", new object[] {
+			NewLateBinding.LateSet(component, null, "Left", new object[] {
 				0
 			}, null, null);
 
-			object argObj1 = component;
-			NewLateBinding.LateSet(argObj1, null, "Top", new object[] {
+			NewLateBinding.LateSet(component, null, "Top", new object[] {
 				0
 			}, null, null);
 
-			object argObj2 = component;
-			NewLateBinding.LateSet(argObj2, null, "Width", new object[] {
+			NewLateBinding.LateSet(component, null, "Width", new object[] {
 				Screen.PrimaryScreen.Bounds.Width
 			}, null, null);
 
-			object argObj3 = component;
-			NewLateBinding.LateSet(argObj3, null, "Height", new object[] {
+			NewLateBinding.LateSet(component, null, "Height", new object[] {
 				Screen.PrimaryScreen.Bounds.Height
 			}, null, null);
-			return;
 		}
 
 		/// <summary>
@@ -48,60 +43,56 @@ namespace AlbeRo.Design
 		/// the origin of whatever holds the component. A vertical or horizontal value other than 1,
 		/// 2 or 3 leaves that axis unchanged.
 		/// </summary>
-		public static void Position(ref object component, ref object refObj, int vertical = 1, int horizontal = 1, int offsetVertical = 0, int offsetHorizontal = 0)
+		public static void Position(ref object component, ref object refObj, int vertical = PV_TOP, int horizontal = PH_LEFT, int offsetVertical = 0, int offsetHorizontal = 0)
 		{
-			object argObj = component;
-			int verticalNum = vertical;
-			if ((verticalNum == PV_TOP))
+			if (vertical == PV_TOP)
 			{
-				NewLateBinding.LateSet(argObj, null, "top", new object[] {
+				NewLateBinding.LateSet(component, null, "top", new object[] {
 					offsetVertical
 				}, null, null);
 			}
-			else if ((verticalNum == PV_MIDDLE))
+			else if (vertical == PV_MIDDLE)
 			{
 				// The division gives a Double. For example, a 600 reference and a 101 component
 				// give 300 - 50.5 = 249.5 plus the offset, converted when assigned.
-				NewLateBinding.LateSet(argObj, null, "top", new object[] {
+				NewLateBinding.LateSet(component, null, "top", new object[] {
 					Operators.AddObject(
 						Operators.SubtractObject(
 							Operators.DivideObject(NewLateBinding.LateGet(refObj, null, "Height", new object[0], null, null, null), 2),
-							Operators.DivideObject(NewLateBinding.LateGet(argObj, null, "Height", new object[0], null, null, null), 2)),
+							Operators.DivideObject(NewLateBinding.LateGet(component, null, "Height", new object[0], null, null, null), 2)),
 						offsetVertical)
 				}, null, null);
 			}
-			else if ((verticalNum == PV_BOTTOM))
+			else if (vertical == PV_BOTTOM)
 			{
 				// Top becomes the reference height less the component height plus the offset, so 600, 100 and 10 give 510.
-				NewLateBinding.LateSet(argObj, null, "top", new object[] {
-					Operators.AddObject(Operators.SubtractObject(NewLateBinding.LateGet(refObj, null, "Height", new object[0], null, null, null), NewLateBinding.LateGet(argObj, null, "Height", new object[0], null, null, null)), offsetVertical)
+				NewLateBinding.LateSet(component, null, "top", new object[] {
+					Operators.AddObject(Operators.SubtractObject(NewLateBinding.LateGet(refObj, null, "Height", new object[0], null, null, null), NewLateBinding.LateGet(component, null, "Height", new object[0], null, null, null)), offsetVertical)
 				}, null, null);
 			}
 
-			int num = horizontal;
-			if ((num == PH_LEFT))
+			if (horizontal == PH_LEFT)
 			{
-				NewLateBinding.LateSet(argObj, null, "left", new object[] {
+				NewLateBinding.LateSet(component, null, "left", new object[] {
 					offsetHorizontal
 				}, null, null);
 			}
-			else if ((num == PH_CENTRE))
+			else if (horizontal == PH_CENTRE)
 			{
-				NewLateBinding.LateSet(argObj, null, "left", new object[] {
+				NewLateBinding.LateSet(component, null, "left", new object[] {
 					Operators.AddObject(
 						Operators.SubtractObject(
 							Operators.DivideObject(NewLateBinding.LateGet(refObj, null, "Width", new object[0], null, null, null), 2),
-							Operators.DivideObject(NewLateBinding.LateGet(argObj, null, "Width", new object[0], null, null, null), 2)),
+							Operators.DivideObject(NewLateBinding.LateGet(component, null, "Width", new object[0], null, null, null), 2)),
 						offsetHorizontal)
 				}, null, null);
 			}
-			else if ((num == PH_RIGHT))
+			else if (horizontal == PH_RIGHT)
 			{
-				NewLateBinding.LateSet(argObj, null, "left", new object[] {
-					Operators.AddObject(Operators.SubtractObject(NewLateBinding.LateGet(refObj, null, "width", new object[0], null, null, null), NewLateBinding.LateGet(argObj, null, "width", new object[0], null, null, null)), offsetHorizontal)
+				NewLateBinding.LateSet(component, null, "left", new object[] {
+					Operators.AddObject(Operators.SubtractObject(NewLateBinding.LateGet(refObj, null, "width", new object[0], null, null, null), NewLateBinding.LateGet(component, null, "width", new object[0], null, null, null)), offsetHorizontal)
 				}, null, null);
 			}
-			return;
 		}
 	}
 }
