@@ -217,9 +217,9 @@ Public Class frmBrowser
     End Sub
 
     Private Sub OnFormResize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
-        AlbeRo.Design.Layout.Position(Me.lblStatus, Me, 2, 2, 0, 0)
+        AlbeRo.Design.Layout.Position(Me.lblStatus, Me, AlbeRo.Design.Layout.PV_MIDDLE, AlbeRo.Design.Layout.PH_CENTRE, 0, 0)
 
-        AlbeRo.Design.Layout.Position(Me.prgStatus, Me, 2, 2, 50, 0)
+        AlbeRo.Design.Layout.Position(Me.prgStatus, Me, AlbeRo.Design.Layout.PV_MIDDLE, AlbeRo.Design.Layout.PH_CENTRE, 50, 0)
     End Sub
 
     Private Sub OnFormShown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
@@ -327,7 +327,7 @@ Public Class frmBrowser
     Private Sub OnFormStatusChange(ByVal msg As String) Handles Me.StatusChange
         Log.Write(msg, 2)
         lblStatus.Text = msg
-        AlbeRo.Design.Layout.Position(lblStatus, Me, 2, 2, 0, 0)
+        AlbeRo.Design.Layout.Position(lblStatus, Me, AlbeRo.Design.Layout.PV_MIDDLE, AlbeRo.Design.Layout.PH_CENTRE, 0, 0)
         Application.DoEvents()
     End Sub
 
@@ -380,12 +380,12 @@ Public Class frmBrowser
                         ChannelUp()
                     End If
 
-                    If (Key.KeyCode >= 48 And Key.KeyCode <= 57) Then
-                        ChannelSet(Key.KeyCode - 48)
+                    If (Key.KeyCode >= Keys.D0 And Key.KeyCode <= Keys.D9) Then
+                        ChannelSet(Key.KeyCode - Keys.D0)
                     End If
 
-                    If (Key.KeyCode >= 96 And Key.KeyCode <= 105) Then
-                        ChannelSet(Key.KeyCode - 96)
+                    If (Key.KeyCode >= Keys.NumPad0 And Key.KeyCode <= Keys.NumPad9) Then
+                        ChannelSet(Key.KeyCode - Keys.NumPad0)
                     End If
             End Select
 
