@@ -27,7 +27,7 @@ Public Class frmBrowser
 
 #Region "Properties & Varibles"
 
-        Private m_fullscreen
+        Private m_fullscreen As Boolean
         Private m_browser As Boolean
         Private m_mouse As Boolean
         Private m_progress As Integer
@@ -165,8 +165,6 @@ Public Class frmBrowser
 
 
     Public Sub TogglePlayerInfo()
-        Dim old = Input.Mouse.Position
-
         Input.Mouse.Position = New Point(Me.Bounds.Left, Me.Bounds.Top) + _
                             New Point(Me.Bounds.Width / 2, Me.Bounds.Height / 3)
 
@@ -213,7 +211,7 @@ Public Class frmBrowser
     End Sub
 
     Private Sub OnBrowserNavigated(ByVal sender As System.Object, ByVal e As System.Windows.Forms.WebBrowserNavigatedEventArgs) Handles WebBrowser.Navigated
-        Status = [String].Format("Successfully connected to server")
+        Status = "Successfully connected to server"
     End Sub
 
     Private Sub OnFormResize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
@@ -296,7 +294,7 @@ Public Class frmBrowser
             Client.InternetSetCookie("https://go.sky.com/", Cookies.Keys(i), Cookies(i))
         Next
 
-        Status = ("Loading Channel List")
+        Status = "Loading Channel List"
         m_xmlstream = wc.OpenRead("http://epgservices.sky.com/4.3.0/api/2.0//region/xml/4110/101")
         m_xmldoc = XDocument.Load(m_xmlstream)
         m_xmlstream.Close()
@@ -352,14 +350,11 @@ Public Class frmBrowser
 
 #Region "Keyboard Events"
     Private Sub OnKeyboardDown(ByRef Key As System.Windows.Forms.KeyEventArgs, ByVal Modifiers As Integer, ByVal Flags As Integer) Handles Keyboard.KeyDown
-        Dim lngReturnValue As Integer
-        Dim strLen As Integer
         Dim strText As New StringBuilder("", 256)
         Dim hWndActive As IntPtr
 
         hWndActive = Window.GetActiveWindow
-        lngReturnValue = Window.GetClassName(hWndActive, strText, 256)
-        strLen = lngReturnValue
+        Window.GetClassName(hWndActive, strText, 256)
 
         If (Window.GetActiveWindow = Me.Handle Or strText.ToString = "AGFullScreenWinClass") Then
             Log.Write(String.Format("Code: {0}, Value: {1}, Flags: {2}, Mod: {3}", Key.KeyCode, Key.KeyValue, Flags, Modifiers), 1)
@@ -399,7 +394,6 @@ Public Class frmBrowser
 #Region "Silverlight Events"
     Private Sub OnSilverlightFullScreen(ByVal state As Boolean) Handles Me.SilverlightFullScreen
         If (state = True) Then
-            Dim currentpos = Input.Mouse.Position
             Dim target As Point = New Point(Client.Frm.Bounds.Left, Client.Frm.Bounds.Top) + _
                                   New Point((Client.Frm.Bounds.Width / 2) + 545, 368) + _
                                   New Point(Settings("fullscreen.offset.x"), Settings("fullscreen.offset.y"))
@@ -414,7 +408,6 @@ Public Class frmBrowser
                 Input.Mouse.Hide()
             End If
         ElseIf (state = False) Then
-            Dim currentpos = Input.Mouse.Position
             Dim target As Point = New Point(Client.Frm.Bounds.Left, Client.Frm.Bounds.Top) + _
                                   New Point(Client.Frm.Bounds.Width() / 2, Client.Frm.Bounds.Height() / 2)
 
